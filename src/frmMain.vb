@@ -70,7 +70,7 @@ Public Class frmMain
 #Region "Support Functions"
     Private Function IsInsideFolder(ByVal filename As String, ByVal baseDir As String) As Boolean
         Try
-            Dim root As String = System.IO.Path.GetFullPath(baseDir).TrimEnd("\"c) & "\"
+            Dim root As String = System.IO.Path.GetFullPath(baseDir & "\")
             Dim full As String = System.IO.Path.GetFullPath(baseDir & "\" & filename)
             Return full.StartsWith(root, StringComparison.OrdinalIgnoreCase)
         Catch ex As Exception
@@ -249,6 +249,7 @@ Public Class frmMain
                 End If
             End If
         Next
+        If ConfigurationManager.AppSettings("LocalIp") <> "" Then localIp = ConfigurationManager.AppSettings("LocalIp")
 
         If localIp.Length > 0 Then
             Listener.Bind(localIp, TFTP_PORT)

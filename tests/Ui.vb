@@ -1,0 +1,82 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+'The one window that the tests share (port 69 stays bound while it lives), run on its own thread
+Public Module Ui
+    Public ReadOnly Win As frmMain = StartWindow()
+    Public ReadOnly ImageDir As String = Path.Combine(Application.StartupPath, "image")
+    'The images with the lengths that the board reports after loading them
+    Public ReadOnly Images As New Dictionary(Of String, Integer) From {
+        {"ap61.rom", 163672}, {"sqfs.ap61.bin", 1531904}, {"vmlinux.ap61.bin.l7", 589824}, {"wbp.GENERIC.WAP2101.gw.bin", 65120}}
+
+    Private Function StartWindow() As frmMain
+        Dim f As frmMain = Nothing
+        Dim shown As New ManualResetEvent(False)
+        Dim th As New Thread(Sub()
+                                 f = New frmMain
+                                 AddHandler f.Shown, Sub() shown.Set()
+                                 Application.Run(f)
+                             End Sub)
+        th.SetApartmentState(ApartmentState.STA)
+        th.IsBackground = True
+        th.Start()
+        If Not shown.WaitOne(30000) Then Throw New TimeoutException("The window did not show")
+        Return f
+    End Function
+
+    'Runs on the window's thread and waits for the result
+    Public Function Run(Of T)(ByVal f As Func(Of T)) As T
+        Return Win.Invoke(f)
+    End Function
+
+    Public Sub Run(ByVal a As Action)
+        Win.Invoke(a)
+    End Sub
+
+    'Waits for the message box with this caption, answers it and returns its text
+    Public Function Dialog(ByVal caption As String, Optional ByVal reply As DialogResult = DialogResult.OK) As String
+        Dim text As String = Nothing
+        WaitFor(Function()
+                    text = Run(Function() Answer(caption, reply))
+                    Return text IsNot Nothing
+                End Function, "message box " & caption)
+        Return text
+    End Function
+
+    'Does the action on the window's thread, answers the message box that it shows, waits for the action's end
+    Public Function Dialog(ByVal action As Action, ByVal caption As String, Optional ByVal reply As DialogResult = DialogResult.OK) As String
+        Dim done = Win.BeginInvoke(action)
+        Dialog = Dialog(caption, reply)
+        Win.EndInvoke(done)
+    End Function
+
+    Private Function Answer(ByVal caption As String, ByVal result As DialogResult) As String
+        For Each box As Form In Application.OpenForms
+            If box.Text = caption AndAlso box.GetType().Name = "MessageBoxForm" Then
+                Dim text As String = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)
+                box.DialogResult = result
+                Return text
+            End If
+        Next
+        Return Nothing
+    End Function
+
+    Public Function MakeImage(ByVal name As String, ByVal length As Integer) As Byte()
+        Dim bytes(length - 1) As Byte
+        Call New Random(length).NextBytes(bytes)
+        Directory.CreateDirectory(ImageDir)
+        File.WriteAllBytes(Path.Combine(ImageDir, name), bytes)
+        Return bytes
+    End Function
+
+    Public Sub WaitFor(ByVal condition As Func(Of Boolean), ByVal what As String, Optional ByVal seconds As Integer = 20)
+        Dim deadline As Date = Now.AddSeconds(seconds)
+        Do Until condition()
+            If Now > deadline Then Throw New TimeoutException("Waited in vain for " & what)
+            Thread.Sleep(100)
+        Loop
+    End Sub
+End Module
