@@ -4,9 +4,11 @@ Imports System.Threading
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-'The one window that the tests share (port 69 stays bound while it lives), run on its own thread
+''The one window that the tests share (port 69 stays bound while it lives), run on its own thread as the Mono start runs it
 Public Module Ui
     Public ReadOnly Win As frmMain = StartWindow()
+    Public Const Port As String = "/dev/ttyUSB0" 'The program's end of the pty pair that .ci/run makes
+    Public Const BoardEnd As String = "/tmp/garbenex-board"
     Public ReadOnly ImageDir As String = Path.Combine(Application.StartupPath, "image")
     'The images with the lengths that the board reports after loading them
     Public ReadOnly Images As New Dictionary(Of String, Integer) From {
@@ -17,6 +19,7 @@ Public Module Ui
         Dim shown As New ManualResetEvent(False)
         Dim th As New Thread(Sub()
                                  f = New frmMain
+                                 SerialEvents.Watch(f)
                                  AddHandler f.Shown, Sub() shown.Set()
                                  Application.Run(f)
                              End Sub)
@@ -63,6 +66,19 @@ Public Module Ui
         Next
         Return Nothing
     End Function
+
+    'Chooses the port in the list and opens it
+    Public Sub OpenPort(ByVal name As String)
+        Run(Sub()
+                Win.btnComRefresh.PerformClick()
+                Win.cboCOM.SelectedItem = name
+                Win.btnOpen.PerformClick()
+            End Sub)
+    End Sub
+
+    Public Sub ClosePort()
+        Run(Sub() If Win.btnOpen.Text = "&Close" Then Win.btnOpen.PerformClick())
+    End Sub
 
     Public Function MakeImage(ByVal name As String, ByVal length As Integer) As Byte()
         Dim bytes(length - 1) As Byte
