@@ -80,6 +80,11 @@ Public Module Ui
         Run(Sub() If Win.btnOpen.Text = "&Close" Then Win.btnOpen.PerformClick())
     End Sub
 
+    'Starts the board stand-in on the board's end of the pty pair, its flash in the folder
+    Public Function StartBoard(ByVal flashDir As String) As Process
+        Return Process.Start("mono", String.Join(" ", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Board.exe"), BoardEnd, flashDir))
+    End Function
+
     Public Function MakeImage(ByVal name As String, ByVal length As Integer) As Byte()
         Dim bytes(length - 1) As Byte
         Call New Random(length).NextBytes(bytes)
