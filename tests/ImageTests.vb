@@ -1,8 +1,6 @@
 Imports System.IO
 
 Public Class ImageTests
-    Private ReadOnly Boxes As CheckBox() = {Win.chkBoot, Win.chkFile, Win.chkKernel, Win.chkWeb}
-    Private ReadOnly Labels As Label() = {Win.lblBoot, Win.lblFile, Win.lblKernel, Win.lblWeb}
 
     <Fact>
     Public Sub EachImageInTheFolderIsReadyWhenChecked()

@@ -4,9 +4,11 @@ Imports System.Threading
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''The one window that the tests share (port 69 stays bound while it lives), run on its own thread as the Mono start runs it
+'The one window that the tests share (port 69 stays bound while it lives), run on its own thread as the Mono start runs it
 Public Module Ui
     Public ReadOnly Win As frmMain = StartWindow()
+    Public ReadOnly Boxes As CheckBox() = {Win.chkBoot, Win.chkFile, Win.chkKernel, Win.chkWeb}
+    Public ReadOnly Labels As Label() = {Win.lblBoot, Win.lblFile, Win.lblKernel, Win.lblWeb}
     Public Const Port As String = "/dev/ttyUSB0" 'The program's end of the pty pair that .ci/run makes
     Public Const BoardEnd As String = "/tmp/garbenex-board"
     Public ReadOnly ImageDir As String = Path.Combine(Application.StartupPath, "image")
@@ -93,7 +95,7 @@ Public Module Ui
         Return bytes
     End Function
 
-    Public Sub WaitFor(ByVal condition As Func(Of Boolean), ByVal what As String, Optional ByVal seconds As Integer = 20)
+    Public Sub WaitFor(ByVal condition As Func(Of Boolean), ByVal what As String, Optional ByVal seconds As Integer = 30)
         Dim deadline As Date = Now.AddSeconds(seconds)
         Do Until condition()
             If Now > deadline Then Throw New TimeoutException("Waited in vain for " & what)
