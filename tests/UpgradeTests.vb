@@ -6,6 +6,7 @@ Public Class UpgradeTests
     <Fact>
     Public Sub EachChosenImageIsLoadedAndFlashedInOrder()
         Dim sent = Images.ToDictionary(Function(i) i.Key, Function(i) MakeImage(i.Key, i.Value))
+        If Directory.Exists(FlashDir) Then Directory.Delete(FlashDir, True)
         Dim board = StartBoard(FlashDir)
         Try
             OpenPort(Port)
