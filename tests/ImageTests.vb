@@ -1,7 +1,6 @@
 Imports System.IO
 
 Public Class ImageTests
-
     <Fact>
     Public Sub EachImageInTheFolderIsReadyWhenChecked()
         For Each image In Images

@@ -1,15 +1,15 @@
 Imports System.IO
 Imports System.Text
-Imports System.Threading
 
 Public Class SerialTests
     <Fact>
     Public Sub TheRefreshedPortOpensAndClosesAndLocksTheLists()
+        Dim state = Function() Run(Function() {Win.btnOpen.Text, Win.cboCOM.Enabled.ToString, Win.cboBaud.Enabled.ToString})
         Try
             OpenPort(Port)
-            Assert.Equal({"&Close", "False", "False"}, Run(Function() {Win.btnOpen.Text, Win.cboCOM.Enabled.ToString, Win.cboBaud.Enabled.ToString}))
+            Assert.Equal({"&Close", "False", "False"}, state())
             ClosePort()
-            Assert.Equal({"&Open", "True", "True"}, Run(Function() {Win.btnOpen.Text, Win.cboCOM.Enabled.ToString, Win.cboBaud.Enabled.ToString}))
+            Assert.Equal({"&Open", "True", "True"}, state())
         Finally
             ClosePort()
         End Try
@@ -19,10 +19,7 @@ Public Class SerialTests
     Public Sub APortThatHasGoneAwayGivesOpenComPortError()
         Dim cable = Process.Start("socat", "pty,raw,echo=0,link=/dev/ttyUSB1 pty,raw,echo=0")
         WaitFor(Function() File.Exists("/dev/ttyUSB1"), "the second pty")
-        Run(Sub()
-                Win.btnComRefresh.PerformClick()
-                Win.cboCOM.SelectedItem = "/dev/ttyUSB1"
-            End Sub)
+        ChoosePort("/dev/ttyUSB1")
         cable.Kill()
         File.Delete("/dev/ttyUSB1")
         Dialog(Sub() Win.btnOpen.PerformClick(), "Open COM port error")

@@ -69,13 +69,17 @@ Public Module Ui
         Return Nothing
     End Function
 
-    'Chooses the port in the list and opens it
-    Public Sub OpenPort(ByVal name As String)
+    'Refreshes the list of ports and chooses this one
+    Public Sub ChoosePort(ByVal name As String)
         Run(Sub()
                 Win.btnComRefresh.PerformClick()
                 Win.cboCOM.SelectedItem = name
-                Win.btnOpen.PerformClick()
             End Sub)
+    End Sub
+
+    Public Sub OpenPort(ByVal name As String)
+        ChoosePort(name)
+        Run(Sub() Win.btnOpen.PerformClick())
     End Sub
 
     Public Sub ClosePort()
