@@ -35,7 +35,7 @@ Public Class frmMain
     Private cIndex As Integer = 0 'Current index of Sck
     Private cEp As IPEndPoint 'Current endpoint
 
-    Private WithEvents sPort As SerialPort
+    Private WithEvents sPort As New SerialPort
     Private sState As String = "" 'Current state of serial port
     Private Const sBoot As String = "load -r -b 0x80100000 ap61.rom" & vbCrLf
     Private Const sBootFla As String = "fis create -l 0x30000 -e 0xbfc00000 RedBoot" & vbCrLf
