@@ -441,7 +441,11 @@ Public Class frmMain
 
     Private Sub onErr(ByVal msg As String)
         For i As Integer = 0 To 255
-            If Sck(i) IsNot Nothing Then Sck(i).Close() 'Close all the opening sockets
+            If Sck(i) IsNot Nothing Then 'Close all the opening sockets
+                Sck(i).Close()
+                RemoveHandler Sck(i).DataArrival, AddressOf Me.WorkerSockets_DataArrival
+                RemoveHandler Sck(i).SocketError, AddressOf Me.WorkerSockets_SocketError
+            End If
             If fStrm(i) IsNot Nothing Then 'Close all file streams
                 fLen(i) = 0
                 fStrm(i).Close()
@@ -503,14 +507,14 @@ Public Class frmMain
                         MessageBox.Show("You selected nothing to upgrade!")
                     End If
                 ElseIf str.IndexOf("Error") >= 0 Then
-                    MessageBox.Show(str, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    onErr(str)
                 End If
 
             Case "loadboot"
                 If str.IndexOf("Raw file loaded 0x80100000-0x80127f57, assumed entry at 0x80100000") >= 0 Then
                     FlashingBoot()
                     SetLblText(lblBoot, "Loaded")
-                ElseIf str.IndexOf("Error") >= 0 Then
+                ElseIf str.IndexOf("Error") >= 0 Or str.IndexOf("timed out") >= 0 Then
                     onErr(str)
                 Else
                     SetLblText(lblBoot, "Loading...")
@@ -530,7 +534,7 @@ Public Class frmMain
                 If str.IndexOf("Raw file loaded 0x80100000-0x8018ffff, assumed entry at 0x80100000") >= 0 Then
                     FlashingKernel()
                     SetLblText(lblKernel, "Loaded")
-                ElseIf str.IndexOf("Error") >= 0 Then
+                ElseIf str.IndexOf("Error") >= 0 Or str.IndexOf("timed out") >= 0 Then
                     onErr(str)
                 Else
                     SetLblText(lblKernel, "Loading...")
@@ -549,7 +553,7 @@ Public Class frmMain
                 If str.IndexOf("Raw file loaded 0x80100000-0x80275fff, assumed entry at 0x80100000") >= 0 Then
                     FlashingFileSystem()
                     SetLblText(lblFile, "Loaded")
-                ElseIf str.IndexOf("Error") >= 0 Then
+                ElseIf str.IndexOf("Error") >= 0 Or str.IndexOf("timed out") >= 0 Then
                     onErr(str)
                 Else
                     SetLblText(lblFile, "Loading...")
@@ -567,7 +571,7 @@ Public Class frmMain
                 If str.IndexOf("Raw file loaded 0x80100000-0x8010fe5f, assumed entry at 0x80100000") >= 0 Then
                     FlashingWeb()
                     SetLblText(lblWeb, "Loaded")
-                ElseIf str.IndexOf("Error") >= 0 Then
+                ElseIf str.IndexOf("Error") >= 0 Or str.IndexOf("timed out") >= 0 Then
                     onErr(str)
                 Else
                     SetLblText(lblWeb, "Loading...")

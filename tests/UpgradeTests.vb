@@ -1,4 +1,7 @@
 Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
 
 Public Class UpgradeTests
     Private ReadOnly FlashDir As String = Path.Combine(Path.GetTempPath(), "garbenex-test-flash")
@@ -50,6 +53,50 @@ Public Class UpgradeTests
         Finally
             Finish(board)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnErrorOnTheServerAddressOrATimedOutLoadStopsTheRunAndItsTransfers()
+        MakeImage("vmlinux.ap61.bin.l7", Images("vmlinux.ap61.bin.l7"))
+        Run(Sub() Win.chkKernel.Checked = True)
+        Dim rrq() As Byte = Encoding.ASCII.GetBytes(ChrW(0) & ChrW(1) & "vmlinux.ap61.bin.l7" & ChrW(0) & "octet" & ChrW(0))
+        Dim worker As IPEndPoint = Nothing
+        'The test plays the board on its end of the pty
+        Using client As New UdpClient, input As New FileStream(BoardEnd, FileMode.Open, FileAccess.Read, FileShare.ReadWrite),
+              output As New FileStream(BoardEnd, FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
+            Dim answer = Sub(until As Integer, line As String)
+                             Do Until input.ReadByte() = until
+                             Loop
+                             Dim b() As Byte = Encoding.ASCII.GetBytes(line & vbCrLf)
+                             output.Write(b, 0, b.Length)
+                             output.Flush()
+                         End Sub
+            client.Client.ReceiveTimeout = 3000
+            client.Send(rrq, rrq.Length, "127.0.0.1", 69)
+            client.Receive(worker) 'Block 1 of a transfer that the error cuts off
+            Try
+                OpenPort(Port)
+                Run(Sub() Win.btnCtrlC.PerformClick())
+                answer(3, "RedBoot> ")
+                answer(13, "Error: bad server address")
+                Assert.Contains("bad server address", Dialog("Error"))
+                Assert.True(Run(Function() Win.btnCtrlC.Enabled)) 'The user can retry, and close the window
+                client.Send(rrq, rrq.Length, "127.0.0.1", 69)
+                client.Receive(worker)
+                client.Send({0, 4, 0, 1}, 4, worker)
+                client.Receive(worker)
+                Assert.Throws(Of SocketException)(Function() client.Receive(worker)) 'Block 2 is sent once
+                Run(Sub() Win.btnCtrlC.PerformClick())
+                answer(3, "RedBoot> ")
+                answer(13, "Default server: 127.0.0.1")
+                answer(13, "Can't load 'vmlinux.ap61.bin.l7': timed out")
+                Assert.Contains("timed out", Dialog("Error"))
+                Assert.Equal("Error! Please check your board and retry it.", Run(Function() Win.lblMsg.Text))
+            Finally
+                ClosePort()
+                Run(Sub() Win.chkKernel.Checked = False)
+            End Try
+        End Using
     End Sub
 
     Private Sub Finish(ByVal board As Process)
