@@ -18,11 +18,7 @@ Public Class StartTests
                                                       other = New frmMain
                                                       other.Show()
                                                   End Sub, "Invalid IP Address"))
-            Run(Sub()
-                    other.btnComRefresh.PerformClick()
-                    other.cboCOM.SelectedItem = Port
-                    other.btnOpen.PerformClick()
-                End Sub)
+            OpenPort(Port, other)
             Assert.Equal("&Close", Run(Function() other.btnOpen.Text)) 'The port opens though the listener is not bound
         Finally
             SetLocalIp("127.0.0.1")

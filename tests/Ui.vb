@@ -69,17 +69,19 @@ Public Module Ui
         Return Nothing
     End Function
 
-    'Refreshes the list of ports and chooses this one
-    Public Sub ChoosePort(ByVal name As String)
+    'Refreshes the list of ports and chooses this one, in the shared window or in another
+    Public Sub ChoosePort(ByVal name As String, Optional ByVal form As frmMain = Nothing)
+        form = If(form, Win)
         Run(Sub()
-                Win.btnComRefresh.PerformClick()
-                Win.cboCOM.SelectedItem = name
+                form.btnComRefresh.PerformClick()
+                form.cboCOM.SelectedItem = name
             End Sub)
     End Sub
 
-    Public Sub OpenPort(ByVal name As String)
-        ChoosePort(name)
-        Run(Sub() Win.btnOpen.PerformClick())
+    Public Sub OpenPort(ByVal name As String, Optional ByVal form As frmMain = Nothing)
+        form = If(form, Win)
+        ChoosePort(name, form)
+        Run(Sub() form.btnOpen.PerformClick())
     End Sub
 
     Public Sub ClosePort()
