@@ -69,13 +69,15 @@ Public Module Ui
         Return Nothing
     End Function
 
-    'Refreshes the list of ports and chooses this one, in the shared window or in another
+    'Refreshes the list of ports and chooses this one, in the shared window or in another; never another port,
+    'as the first one listed can be /dev/ttyS0, the machine's own console
     Public Sub ChoosePort(ByVal name As String, Optional ByVal form As frmMain = Nothing)
         form = If(form, Win)
         Run(Sub()
                 form.btnComRefresh.PerformClick()
                 form.cboCOM.SelectedItem = name
             End Sub)
+        Assert.Equal(name, Run(Function() form.cboCOM.Text))
     End Sub
 
     Public Sub OpenPort(ByVal name As String, Optional ByVal form As frmMain = Nothing)
