@@ -78,7 +78,7 @@ Public Class frmMain
         End Try
     End Function
 
-    Private Function isFileExist(ByVal filename As String, ByVal path As String) As Long
+    Private Function GetFileLength(ByVal filename As String, ByVal path As String) As Long
         If My.Computer.FileSystem.FileExists(path & "\" & filename) Then
             Return My.Computer.FileSystem.GetFileInfo(path & "\" & filename).Length
         Else
@@ -818,7 +818,7 @@ Public Class frmMain
                 Dim fName As String = System.Text.Encoding.Default.GetString(dat, 2, sep - 2)
                 Dim fMode As String = System.Text.Encoding.Default.GetString(dat, sep + 1, fModeSep - sep - 1)
                 Dim fLength As Long = 0
-                If IsInsideFolder(fName, sPath) Then fLength = isFileExist(fName, sPath)
+                If IsInsideFolder(fName, sPath) Then fLength = GetFileLength(fName, sPath)
                 If fLength = 0 Then
                     Listener.SendTo(BuildErrorBytes(ER_FILE_NOT_FOUND, "Sorry, I have no this file~"), remoteEp)
                     Exit Sub
@@ -892,7 +892,7 @@ Public Class frmMain
 #Region "CheckBox"
     Private Sub chkBoot_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkBoot.CheckedChanged
         If chkBoot.Checked Then
-            Dim len As Long = isFileExist("ap61.rom", sPath)
+            Dim len As Long = GetFileLength("ap61.rom", sPath)
             If len > 0 Then
                 If len <> 163672 Then
                     Dim result As DialogResult
@@ -920,7 +920,7 @@ Public Class frmMain
 
     Private Sub chkFile_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkFile.CheckedChanged
         If chkFile.Checked Then
-            Dim len As Long = isFileExist("sqfs.ap61.bin", sPath)
+            Dim len As Long = GetFileLength("sqfs.ap61.bin", sPath)
             If len > 0 Then
                 lblFile.Text = "Ready"
             Else
@@ -935,7 +935,7 @@ Public Class frmMain
 
     Private Sub chkKernel_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkKernel.CheckedChanged
         If chkKernel.Checked Then
-            Dim len As Long = isFileExist("vmlinux.ap61.bin.l7", sPath)
+            Dim len As Long = GetFileLength("vmlinux.ap61.bin.l7", sPath)
             If len > 0 Then
                 lblKernel.Text = "Ready"
             Else
@@ -950,7 +950,7 @@ Public Class frmMain
 
     Private Sub chkWeb_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkWeb.CheckedChanged
         If chkWeb.Checked Then
-            Dim len As Long = isFileExist("wbp.GENERIC.WAP2101.gw.bin", sPath)
+            Dim len As Long = GetFileLength("wbp.GENERIC.WAP2101.gw.bin", sPath)
             If len > 0 Then
                 lblWeb.Text = "Ready"
             Else
