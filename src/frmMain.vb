@@ -85,14 +85,13 @@ Public Class frmMain
             Return 0
         End If
     End Function
+#End Region
 
+#Region "Socket Operation"
     ' BuildErrorBytes Method
     ' Build Error Bytes for TFTP Server to send back to the user
     ' errCode    (Input) Error Number (i.e. 1 - File Not Found)
     ' errMsg     (Input) Error Message
-#End Region
-
-#Region "Socket Operation"
     Private Function BuildErrorBytes(ByVal errCode As Integer, ByVal errMsg As String) As Byte()
         Dim errBuff() As Byte
         Dim msgBuff() As Byte
